@@ -50,6 +50,17 @@ Public Class CRDate
         End Set
 
     End Property
+    Public Property FinYear As String
+        Get
+            Return m_FinYear
+        End Get
+
+        Set(ByVal Value As String)
+
+            m_FinYear = Value
+        End Set
+
+    End Property
     Public Property Font() As System.Drawing.Font
         Get
             Return TextBox1.Font
@@ -108,7 +119,7 @@ Public Class CRDate
         ElseIf e.KeyCode = Keys.Up Then
             SendKeys.Send("+{tab}")
         End If
-      
+        RaiseEvent Keydown(sender, e)
     End Sub
 
     Public Property Text() As String

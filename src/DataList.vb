@@ -231,6 +231,7 @@ Public Class DataList
     End Sub
 
     Private Sub TextBox1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TextBox1.KeyDown
+        RaiseEvent Keydown(sender, e)
 
         ' Down, Up and Enter act like Tab only once a value is chosen. Otherwise they are
         ' swallowed and focus stays here.
@@ -266,6 +267,7 @@ Public Class DataList
             MsgBox("empty")
             e.Cancel = True
         End If
+        RaiseEvent Validating(sender, e)
 
     End Sub
     ''' <summary>
@@ -451,6 +453,12 @@ Public Class DataList
         Mformtop = Me.Top
         Mformleft = Me.Left
 
+    End Sub
+    Private Sub TextBox1_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox1.TextChanged
+        RaiseEvent TextChanged(sender, e)
+    End Sub
+    Private Sub TextBox1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox1.KeyPress
+        RaiseEvent Keypress(sender, e)
     End Sub
     Private Sub TextBox1_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox1.LostFocus
         TextBox1.BackColor = M_LOSTFOCUScOLOR
