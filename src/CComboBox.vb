@@ -155,9 +155,9 @@ Public Class CComboBox
             End If
         Else
             cmbFocus()
-            ' SendWait lets the drop-down open on the newly focused combo before the typed
-            ' character is replayed into it.
-            System.Windows.Forms.SendKeys.SendWait("{f4}")
+            ' The list opens on the newly focused combo before the typed character is replayed
+            ' into it.
+            ComboBox1.DroppedDown = True
             ' Only printable characters from 33 to 126 are passed on, so space and control keys
             ' just open the list.
             If Asc(e.KeyChar) > 32 And Asc(e.KeyChar) < 127 Then

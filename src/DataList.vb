@@ -371,7 +371,7 @@ Public Class DataList
         FRM.Text = FRM.Top & " l: " & FRM.Left
         FRM.Text = "Select"
 
-        ' Blocks until an Enter handler hides the window.
+        ' Blocks until an Enter handler sets the window's DialogResult.
         FRM.ShowDialog()
         TextBox1.Text = MreturnText
         Mreturnvalue = Mreturnvalue
@@ -398,7 +398,7 @@ Public Class DataList
                     Mreturnvalue = LV1.Items(0).SubItems(0).Text
                 End If
             End If
-            FRM.Hide()
+            FRM.DialogResult = DialogResult.OK
             e.Handled = True
         Else
 
@@ -430,10 +430,10 @@ Public Class DataList
                         Mreturnvalue = LV1.Items(0).SubItems(0).Text
                     End If
                 End If
-                FRM.Hide()
+                FRM.DialogResult = DialogResult.OK
                 e.Handled = True
             Else
-                FRM.Hide()
+                FRM.DialogResult = DialogResult.OK
                 e.Handled = True
             End If
 

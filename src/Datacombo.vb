@@ -90,7 +90,7 @@ Public Class Datacombo
 
     Private Sub ComboBox1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles ComboBox1.KeyPress
         If Asc(e.KeyChar) = 13 Then
-            SendKeys.SendWait("{TAB}")
+            SendKeys.Send("{TAB}")
         End If
         RaiseEvent Keypress(sender, e)
     End Sub
@@ -179,7 +179,7 @@ Public Class Datacombo
             ' An empty box opens the list. Otherwise Down and Up act as Tab and Shift+Tab.
             If Trim(TextBox1.Text) = "" And m_TotalRows > 0 Then
                 DcFocus()
-                SendKeys.Send("{F4}")
+                ComboBox1.DroppedDown = True
             Else
                 SendKeys.Send("{TAB}")
             End If
@@ -187,7 +187,7 @@ Public Class Datacombo
             If e.KeyCode = Keys.Up Then
                 If Trim(TextBox1.Text) = "" And m_TotalRows > 0 Then
                     DcFocus()
-                    SendKeys.Send("{F4}")
+                    ComboBox1.DroppedDown = True
                 Else
                     SendKeys.Send("+{TAB}")
                 End If
@@ -218,15 +218,15 @@ Public Class Datacombo
                 ' list instead of moving to the next field.
                 If ComboBox1.FindString(ComboBox1.Text) = -1 Then
                     DcFocus()
-                    SendKeys.Send("{F4}")
+                    ComboBox1.DroppedDown = True
                 Else
                     SendKeys.Send("{TAB}")
                 End If
             Else
-                ' SendWait lets the F4 drop-down finish before the text is seeded. Otherwise the
-                ' drop-down could reset the seeded text.
+                ' The list is dropped before the text is seeded, so the drop-down cannot reset the
+                ' seeded text.
                 DcFocus()
-                SendKeys.SendWait("{F4}")
+                ComboBox1.DroppedDown = True
                 ' Only printable characters from 33 to 126 seed the combo text. Because TextBox1
                 ' is now hidden, the typed key would otherwise be lost. Space and control keys
                 ' just open the list.
