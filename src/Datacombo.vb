@@ -91,6 +91,8 @@ Public Class Datacombo
     Private Sub ComboBox1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles ComboBox1.KeyPress
         If Asc(e.KeyChar) = 13 Then
             SendKeys.Send("{TAB}")
+            ' Handled, or Mono's combo drops the chosen row (SelectedIndex -1) and keeps its text.
+            e.Handled = True
         End If
         RaiseEvent Keypress(sender, e)
     End Sub
