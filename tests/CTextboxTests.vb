@@ -1,0 +1,20 @@
+Public Class CTextboxTests
+    <Fact>
+    Public Sub RoundsAmountsStripsApostrophesAndTellsWhetherAVisitChangedTheText()
+        Dim remarks As New ObtaTra.CTextbox
+        Dim amount As New ObtaTra.CTextbox With {.TextType = 2}
+        Dim last As New TextBox
+        Run(Async Function(form)
+                ' Mono's SendKeys types no apostrophe, so it stands in the box as if pasted.
+                remarks.Controls(0).Text = "it's"
+                Await Type("{ENTER}")
+                Assert.Equal("its", remarks.Text)
+                Assert.True(remarks.TextValueChanged)
+                Await Type("3.14159{ENTER}")
+                Assert.Equal("3.14", amount.Text)
+                Assert.True(last.Focused)
+                Await Type("+{TAB}{TAB}")
+                Assert.False(amount.TextValueChanged)
+            End Function, remarks, amount, last)
+    End Sub
+End Class

@@ -1,0 +1,56 @@
+Public Class CComboBoxTests
+    <Fact>
+    Public Sub LeavingWithNoChoiceTakesTheFirstItemAndAnEmptyListTakesNoKeys()
+        Dim unit As New ObtaTra.CComboBox
+        unit.Items.AddRange({"Nos", "Kg", "Litre"})
+        Dim empty As New ObtaTra.CComboBox
+        Dim last As New TextBox
+        Run(Async Function(form)
+                Await Type("{TAB}")
+                Assert.Equal("Nos", unit.Text)
+                Await Type("abc")
+                Assert.Equal("", empty.Text)
+                Await Type("{ENTER}")
+                Assert.True(last.Focused)
+            End Function, unit, empty, last)
+    End Sub
+
+    <Fact>
+    Public Sub AKeyThatOpensTheListTypesNoLetterOfItsOwn()
+        Dim unit As New ObtaTra.CComboBox
+        unit.Items.AddRange({"Tea", "Salt", "Banana"})
+        Run(Async Function(form)
+                Await Type(" ")
+                Assert.True(unit.Controls.OfType(Of ComboBox)().Single().DroppedDown)
+                Assert.Equal("Tea", unit.Text)
+                Await Type("b")
+                Assert.Equal("Banana", unit.Text)
+            End Function, unit, New TextBox)
+    End Sub
+End Class
+
+Public Class DatacomboTests
+    Private Shared Function Parties() As ObtaTra.Datacombo
+        Dim table As New DataTable()
+        table.Columns.Add("Code")
+        table.Columns.Add("Name")
+        table.Rows.Add("P01", "Anand Traders")
+        table.Rows.Add("P02", "Bharat Stores")
+        table.Rows.Add("P03", "Chetan & Sons")
+        Return New ObtaTra.Datacombo With {.DisplayMember = "Name", .ValueMember = "Code", .DataSource = table}
+    End Function
+
+    <Fact>
+    Public Sub ShowsTheChosenRowsNameAndGivesItsCode()
+        Dim party = Parties()
+        Dim last As New TextBox
+        Run(Async Function(form)
+                Await Type(" ")
+                Assert.True(party.Controls.OfType(Of ComboBox)().Single().DroppedDown)
+                Await Type("{DOWN}{DOWN}{ENTER}")
+                Assert.Equal("Chetan & Sons", party.Text)
+                Assert.Equal("P03", party.SelectedValue)
+                Assert.True(last.Focused)
+            End Function, party, last)
+    End Sub
+End Class
