@@ -25,26 +25,14 @@ Public Class ExampleForm
         ClientSize = New Drawing.Size(330, 230)
         Unit.Items.AddRange({"Nos", "Kg", "Litre", "Metre", "Box"})
 
-        Dim parties As New DataTable()
-        parties.Columns.Add("Code")
-        parties.Columns.Add("Name")
-        parties.Rows.Add("P01", "Anand Traders")
-        parties.Rows.Add("P02", "Bharat Stores")
-        parties.Rows.Add("P03", "Chetan & Sons")
         Party.DisplayMember = "Name"
         Party.ValueMember = "Code"
-        Party.DataSource = parties
+        Party.DataSource = CodeNames("P01", "Anand Traders", "P02", "Bharat Stores", "P03", "Chetan & Sons")
 
-        Dim items As New DataSet()
-        Dim table As DataTable = items.Tables.Add("Items")
-        table.Columns.Add("Code")
-        table.Columns.Add("Name")
-        table.Rows.Add("I01", "Rice (Basmati)")
-        table.Rows.Add("I02", "Sugar")
-        table.Rows.Add("I03", "Tea - Assam")
-        table.Rows.Add("I04", "Salt")
         Item.DisplayMember = "Name"
         Item.ValueMember = "Code"
+        Dim items As New DataSet()
+        items.Tables.Add(CodeNames("I01", "Rice (Basmati)", "I02", "Sugar", "I03", "Tea - Assam", "I04", "Salt"))
         Item.DataSource = items
 
         Dim fields As Control() = {Remarks, Amount, BillDate, Unit, Party, Item}
@@ -56,6 +44,17 @@ Public Class ExampleForm
             Controls.Add(fields(i))
         Next
     End Sub
+
+    ''' <summary>A (Code, Name) table of the given code and name pairs, as a caller reads from its database.</summary>
+    Private Shared Function CodeNames(ParamArray pairs As String()) As DataTable
+        Dim table As New DataTable()
+        table.Columns.Add("Code")
+        table.Columns.Add("Name")
+        For i As Integer = 0 To pairs.Length - 1 Step 2
+            table.Rows.Add(pairs(i), pairs(i + 1))
+        Next
+        Return table
+    End Function
 
     Protected Overrides Sub OnFormClosed(e As FormClosedEventArgs)
         Console.WriteLine("Remarks=" & Remarks.Text)

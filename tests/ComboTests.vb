@@ -31,12 +31,7 @@ End Class
 
 Public Class DatacomboTests
     Private Shared Function Parties() As ObtaTra.Datacombo
-        Dim table As New DataTable()
-        table.Columns.Add("Code")
-        table.Columns.Add("Name")
-        table.Rows.Add("P01", "Anand Traders")
-        table.Rows.Add("P02", "Bharat Stores")
-        table.Rows.Add("P03", "Chetan & Sons")
+        Dim table = CodeNames("P01", "Anand Traders", "P02", "Bharat Stores", "P03", "Chetan & Sons")
         Return New ObtaTra.Datacombo With {.DisplayMember = "Name", .ValueMember = "Code", .DataSource = table}
     End Function
 

@@ -1,16 +1,11 @@
 Public Class DataListTests
     Private Shared Function Items() As ObtaTra.DataList
         Dim data As New DataSet()
-        Dim table As DataTable = data.Tables.Add("Items")
-        table.Columns.Add("Code")
-        table.Columns.Add("Name")
-        table.Rows.Add("I01", "Rice (Basmati)")
-        table.Rows.Add("I02", "Abc1 Soap")
-        table.Rows.Add("I03", "Sugar")
+        data.Tables.Add(CodeNames("I01", "Rice (Basmati)", "I02", "Abc1 Soap", "I03", "Sugar"))
         Return New ObtaTra.DataList With {.DisplayMember = "Name", .ValueMember = "Code", .DataSource = data}
     End Function
 
-    ''' <summary>The search window the list opened, with its names as they stand.</summary>
+    ''' <summary>The search window the list opened, given the keyboard.</summary>
     Private Shared Function SearchWindow() As Form
         Dim window As Form = Application.OpenForms.Cast(Of Form)().Last()
         Assert.Equal("Select", window.Text)

@@ -48,6 +48,17 @@ Friend Module Host
         Await Task.Delay(300)
     End Function
 
+    ''' <summary>A (Code, Name) table of the given code and name pairs.</summary>
+    Function CodeNames(ParamArray pairs As String()) As DataTable
+        Dim table As New DataTable("Rows")
+        table.Columns.Add("Code")
+        table.Columns.Add("Name")
+        For i As Integer = 0 To pairs.Length - 1 Step 2
+            table.Rows.Add(pairs(i), pairs(i + 1))
+        Next
+        Return table
+    End Function
+
     ''' <summary>Gives a shown form the keyboard, as a window manager would; Xvfb has none.</summary>
     Sub GiveKeyboard(form As Form)
         Dim display As IntPtr = XOpenDisplay(IntPtr.Zero)
