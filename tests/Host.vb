@@ -1,7 +1,6 @@
 Imports System.Globalization
 Imports System.Runtime.ExceptionServices
 Imports System.Threading
-Imports System.Threading.Tasks
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
