@@ -78,11 +78,13 @@ Public Class Datacombo
     End Sub
 
     Private Sub ComboBox1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles ComboBox1.KeyDown
-        ' KeyDown runs before KeyPress. An unmatched Enter therefore moves to a list item first,
-        ' and KeyPress then tabs out.
+        ' KeyDown runs before KeyPress. Enter therefore first chooses the row that the text starts,
+        ' or, unmatched, moves to a list item, and KeyPress then tabs out.
         If e.KeyCode = Keys.Enter Then
             If ComboBox1.FindString(ComboBox1.Text) = -1 Then
                 SendKeys.SendWait("{down}")
+            Else
+                ComboBox1.SelectedIndex = ComboBox1.FindString(ComboBox1.Text)
             End If
         End If
         RaiseEvent Keydown(sender, e)

@@ -47,5 +47,16 @@ Public Class DatacomboTests
                 Assert.Equal("P03", party.SelectedValue)
                 Assert.True(last.Focused)
             End Function, party, last)
+
+        ' A typed name and Enter take the first row that the name starts.
+        Dim typed = Parties()
+        Dim after As New TextBox
+        Run(Async Function(form)
+                Await Type("b")
+                Await Type("{ENTER}")
+                Assert.Equal("Bharat Stores", typed.Text)
+                Assert.Equal("P02", typed.SelectedValue)
+                Assert.True(after.Focused)
+            End Function, typed, after)
     End Sub
 End Class
