@@ -13,8 +13,6 @@ Public Class CComboBox
         ComboBox1.Visible = False
         ' DropDownList allows only values from Items.
         ComboBox1.DropDownStyle = ComboBoxStyle.DropDownList
-        M_gOTFOCUScOLOR = Color.LightCyan
-        M_LOSTFOCUScOLOR = Color.White
         ComboBox1.BackColor = M_LOSTFOCUScOLOR
     End Sub
     ''' <summary>
@@ -39,7 +37,7 @@ Public Class CComboBox
             Me.Height = ComboBox1.Height
         End Set
     End Property
-    Private M_gOTFOCUScOLOR As Color
+    Private M_gOTFOCUScOLOR As Color = Color.LightCyan
     Public Property Gotfocuscolor() As Color
         Get
             Return M_gOTFOCUScOLOR
@@ -48,7 +46,7 @@ Public Class CComboBox
             M_gOTFOCUScOLOR = Value
         End Set
     End Property
-    Private M_LOSTFOCUScOLOR As Color
+    Private M_LOSTFOCUScOLOR As Color = Color.White
     Public Property Lostfocuscolor() As Color
         Get
             Return M_LOSTFOCUScOLOR

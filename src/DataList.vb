@@ -7,8 +7,8 @@ Public Class DataList
     Dim IsOk As Boolean
     Dim m_TotalRows As Single
 
-    Dim M_gOTFOCUScOLOR As Color
-    Dim M_LOSTFOCUScOLOR As Color
+    Dim M_gOTFOCUScOLOR As Color = Color.LightCyan
+    Dim M_LOSTFOCUScOLOR As Color = System.Drawing.Color.White
 
 
     Dim Mvaluemember As String
@@ -69,9 +69,6 @@ Public Class DataList
         LV1.View = View.Details
         FRM.Controls.Add(LV1)
         FRM.Controls.Add(txtSearch)
-
-        M_gOTFOCUScOLOR = Color.LightCyan
-        M_LOSTFOCUScOLOR = System.Drawing.Color.White
 
     End Sub
 

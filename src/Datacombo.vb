@@ -4,8 +4,8 @@
 ''' </summary>
 Public Class Datacombo
     Private m_TotalRows As Single
-    Private M_gOTFOCUScOLOR As Color
-    Private M_LOSTFOCUScOLOR As Color
+    Private M_gOTFOCUScOLOR As Color = Color.LightCyan
+    Private M_LOSTFOCUScOLOR As Color = Color.White
 
     Public Event TextChanged(ByVal sender As Object, ByVal e As Object)
     Public Event Keydown(ByVal sender As Object, ByVal e As Object)
@@ -22,8 +22,6 @@ Public Class Datacombo
         ComboBox1.Visible = False
         ' Nothing else here changes this value, so the list-opening branches stay active.
         m_TotalRows = 10
-        M_gOTFOCUScOLOR = Color.LightCyan
-        M_LOSTFOCUScOLOR = Color.White
         ComboBox1.BackColor = M_LOSTFOCUScOLOR
     End Sub
 
