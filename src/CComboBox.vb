@@ -157,16 +157,17 @@ Public Class CComboBox
             ' into it.
             ComboBox1.DroppedDown = True
             ' Only printable characters from 33 to 126 are passed on, so space and control keys
-            ' just open the list.
+            ' just open the list. The character picks the next item it starts, as typing it in the
+            ' list does; SendKeys would read + ^ % ~ ( ) { } as codes of its own.
             If Asc(e.KeyChar) > 32 And Asc(e.KeyChar) < 127 Then
-                System.Windows.Forms.SendKeys.Send(e.KeyChar)
+                If ComboBox1.FindString(e.KeyChar, ComboBox1.SelectedIndex) >= 0 Then ComboBox1.SelectedIndex = ComboBox1.FindString(e.KeyChar, ComboBox1.SelectedIndex)
             End If
         End If
     End Sub
     Private Sub TextBox1_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox1.LostFocus
         ' Leaving with items but no selection picks the first item, so the field is not left
-        ' blank.
-        If ComboBox1.SelectedIndex < 0 Then
+        ' blank. A swap to the shown list is not leaving, so the list opens with no choice made.
+        If ComboBox1.SelectedIndex < 0 And Not ComboBox1.Visible Then
             If ComboBox1.Items.Count > 0 Then
                 ComboBox1.SelectedIndex = 0
             End If

@@ -18,13 +18,20 @@ Public Class CComboBoxTests
     <Fact>
     Public Sub AKeyThatOpensTheListTypesNoLetterOfItsOwn()
         Dim unit As New ObtaTra.CComboBox
-        unit.Items.AddRange({"Tea", "Salt", "Banana"})
+        unit.Items.AddRange({"Tea", "Salt", "Banana", "(None)"})
         Run(Async Function(form)
                 Await Type(" ")
                 Assert.True(unit.Controls.OfType(Of ComboBox)().Single().DroppedDown)
-                Assert.Equal("Tea", unit.Text)
+                Assert.Equal("", unit.Text)
                 Await Type("b")
                 Assert.Equal("Banana", unit.Text)
+                ' A parenthesis picks its item too. Mono's SendKeys cannot type one, so the box is
+                ' handed the key press that typing it gives.
+                Await Type("{TAB}+{TAB}")
+                Dim box = unit.Controls.OfType(Of TextBox)().Single()
+                GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {New KeyPressEventArgs("("c)})
+                Await Task.Delay(300)
+                Assert.Equal("(None)", unit.Text)
             End Function, unit, New TextBox)
     End Sub
 End Class
