@@ -144,9 +144,9 @@ Public Class CTextbox
             If TextType <> -1 Then
                 TextBox1.TextAlign = HorizontalAlignment.Right
                 ' Val reads only a leading number with "." as decimal separator, so "abc" or empty
-                ' text becomes "0". Math.Round rounds midpoints to even, so 2.5 with TextType 0
-                ' gives "2".
-                TextBox1.Text = Math.Round(Val(TextBox1.Text), TextType)
+                ' text becomes "0", and the result is written back with "." in any culture.
+                ' Math.Round rounds midpoints to even, so 2.5 with TextType 0 gives "2".
+                TextBox1.Text = Math.Round(Val(TextBox1.Text), TextType).ToString(Globalization.CultureInfo.InvariantCulture)
             Else
                 TextBox1.TextAlign = HorizontalAlignment.Left
                 TextBox1.Text = Replace(TextBox1.Text, "'", "")
@@ -196,7 +196,7 @@ Public Class CTextbox
     Private Sub TextBox1_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles TextBox1.Validating
         If TextType <> -1 Then
             TextBox1.TextAlign = HorizontalAlignment.Right
-            TextBox1.Text = Math.Round(Val(TextBox1.Text), TextType)
+            TextBox1.Text = Math.Round(Val(TextBox1.Text), TextType).ToString(Globalization.CultureInfo.InvariantCulture)
         Else
             TextBox1.TextAlign = HorizontalAlignment.Left
             TextBox1.Text = Replace(TextBox1.Text, "'", "")
@@ -213,7 +213,7 @@ Public Class CTextbox
             M_textType = value
             If TextType <> -1 Then
                 TextBox1.TextAlign = HorizontalAlignment.Right
-                TextBox1.Text = Math.Round(Val(TextBox1.Text), TextType)
+                TextBox1.Text = Math.Round(Val(TextBox1.Text), TextType).ToString(Globalization.CultureInfo.InvariantCulture)
             Else
                 TextBox1.TextAlign = HorizontalAlignment.Left
                 TextBox1.Text = Replace(TextBox1.Text, "'", "")

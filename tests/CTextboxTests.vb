@@ -15,6 +15,12 @@ Public Class CTextboxTests
                 Assert.True(last.Focused)
                 Await Type("+{TAB}{TAB}")
                 Assert.False(amount.TextValueChanged)
+                ' Where the culture writes a decimal comma, a second visit still reads the rounded amount
+                ' whole. The culture is set from the box's own event, in the thread's context.
+                AddHandler amount.GotFocus, Sub() Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+                Await Type("+{TAB}3.14159{ENTER}")
+                Await Type("+{TAB}{TAB}")
+                Assert.Equal("3.14", amount.Text)
             End Function, remarks, amount, last)
     End Sub
 End Class
