@@ -37,6 +37,7 @@ Public Class DataList
 
 
     Private Sub DataList_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        FRM.Dispose()
         FRM = Nothing
     End Sub
     Private Sub datalist_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -404,9 +405,9 @@ Public Class DataList
 
     Private Sub LV1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles LV1.KeyDown
         If e.KeyCode = Keys.Up Then
-            ' Up on the first row goes back to the search box. Down in the search box goes into
-            ' the list.
-            If LV1.FocusedItem.Index = 0 Then
+            ' Up on the first row, or with no row focused, goes back to the search box. Down in the
+            ' search box goes into the list.
+            If LV1.FocusedItem Is Nothing OrElse LV1.FocusedItem.Index = 0 Then
                 txtSearch.Focus()
             End If
         End If
@@ -419,7 +420,7 @@ Public Class DataList
         If (Asc(e.KeyChar) = Keys.Enter) Then
             If (Asc(e.KeyChar) = Keys.Enter) Then
                 If LV1.Items.Count > 0 Then
-                    If LV1.Focused Then
+                    If LV1.Focused And LV1.FocusedItem IsNot Nothing Then
                         MreturnText = LV1.FocusedItem.SubItems(1).Text
                         Mreturnvalue = LV1.FocusedItem.SubItems(0).Text
                     Else

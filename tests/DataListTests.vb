@@ -51,6 +51,21 @@ Public Class DataListTests
                 Await Type("{ENTER}")
                 Assert.Equal("I01", item.SelectedValue)
             End Function, item, last)
+
+        ' Up in an empty list, where no row has focus, goes back to the search box.
+        Dim none As New DataSet()
+        none.Tables.Add(CodeNames())
+        Dim empty As New ObtaTra.DataList With {.DisplayMember = "Name", .ValueMember = "Code", .DataSource = none}
+        Run(Async Function(form)
+                Await Type("s")
+                Dim window = SearchWindow()
+                Await Type("{DOWN}{UP}")
+                Dim backInSearch = window.Controls.OfType(Of TextBox)().Single().Focused
+                Using New MessageWatch
+                    Await Type("{ENTER}")
+                End Using
+                Assert.True(backInSearch)
+            End Function, empty, New TextBox)
     End Sub
 
     <Fact>

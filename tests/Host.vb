@@ -21,6 +21,9 @@ Friend Module Host
         Thread.CurrentThread.CurrentCulture = New CultureInfo("en-GB")
         Dim failure As ExceptionDispatchInfo = Nothing
         Dim form As New Form With {.ShowInTaskbar = False}
+        ' A handler's exception fails the test, where Mono would show its own dialog and wait.
+        Dim thrown As ThreadExceptionEventHandler = Sub(sender, e) failure = ExceptionDispatchInfo.Capture(e.Exception)
+        AddHandler Application.ThreadException, thrown
         For i As Integer = 0 To fields.Length - 1
             fields(i).Location = New Drawing.Point(10, 10 + i * 35)
             fields(i).TabIndex = i
@@ -38,6 +41,7 @@ Friend Module Host
                 form.Dispose()
             End Sub
         Application.Run(form)
+        RemoveHandler Application.ThreadException, thrown
         If failure IsNot Nothing Then failure.Throw()
     End Sub
 
