@@ -2,8 +2,8 @@ Public Class CommonFunction
     Public Shared Sub ListViewAddNewItem(LV As System.Windows.Forms.ListView, COUNTER As Double)
         Dim LI As System.Windows.Forms.ListViewItem
         LI = LV.Items.Add(COUNTER)
-        ' Adds one empty sub-item per column after the counter text.
-        For I As Double = 1 To LV.Columns.Count
+        ' The counter text fills the first column; each further column gets an empty sub-item.
+        For I As Double = 2 To LV.Columns.Count
             LI.SubItems.Add("")
         Next
     End Sub

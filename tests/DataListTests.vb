@@ -107,12 +107,12 @@ End Class
 
 Public Class CommonFunctionTests
     <Fact>
-    Public Sub ListViewAddNewItemAddsTheCounterWithAnEmptySubItemPerColumn()
+    Public Sub ListViewAddNewItemFillsEachColumnTheCounterFirst()
         Dim list As New ListView
         list.Columns.Add("Code")
         list.Columns.Add("Description")
         ObtaTra.CommonFunction.ListViewAddNewItem(list, 7)
         Dim row = Assert.Single(list.Items.Cast(Of ListViewItem)())
-        Assert.Equal({"7", "", ""}, row.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(part) part.Text))
+        Assert.Equal({"7", ""}, row.SubItems.Cast(Of ListViewItem.ListViewSubItem)().Select(Function(part) part.Text))
     End Sub
 End Class
