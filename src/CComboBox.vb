@@ -160,7 +160,8 @@ Public Class CComboBox
             ' just open the list. The character picks the next item it starts, as typing it in the
             ' list does; SendKeys would read + ^ % ~ ( ) { } as codes of its own.
             If Asc(e.KeyChar) > 32 And Asc(e.KeyChar) < 127 Then
-                If ComboBox1.FindString(e.KeyChar, ComboBox1.SelectedIndex) >= 0 Then ComboBox1.SelectedIndex = ComboBox1.FindString(e.KeyChar, ComboBox1.SelectedIndex)
+                Dim found As Integer = ComboBox1.FindString(e.KeyChar, ComboBox1.SelectedIndex)
+                If found >= 0 Then ComboBox1.SelectedIndex = found
             End If
         End If
     End Sub
