@@ -167,8 +167,8 @@ Public Class CComboBox
     End Sub
     Private Sub TextBox1_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox1.LostFocus
         ' Leaving with items but no selection picks the first item, so the field is not left
-        ' blank. A swap to the shown list is not leaving, so the list opens with no choice made.
-        If ComboBox1.SelectedIndex < 0 And Not ComboBox1.Visible Then
+        ' blank.
+        If ComboBox1.SelectedIndex < 0 Then
             If ComboBox1.Items.Count > 0 Then
                 ComboBox1.SelectedIndex = 0
             End If

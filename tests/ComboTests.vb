@@ -22,7 +22,7 @@ Public Class CComboBoxTests
         Run(Async Function(form)
                 Await Type(" ")
                 Assert.True(unit.Controls.OfType(Of ComboBox)().Single().DroppedDown)
-                Assert.Equal("", unit.Text)
+                Assert.Equal("Tea", unit.Text)
                 Await Type("b")
                 Assert.Equal("Banana", unit.Text)
                 ' A parenthesis picks its item too. Mono's SendKeys cannot type one, so the box is
