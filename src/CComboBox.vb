@@ -13,7 +13,7 @@ Public Class CComboBox
         ComboBox1.Visible = False
         ' DropDownList allows only values from Items.
         ComboBox1.DropDownStyle = ComboBoxStyle.DropDownList
-        ComboBox1.BackColor = M_LOSTFOCUScOLOR
+        ComboBox1.BackColor = m_LostFocusColor
     End Sub
     ''' <summary>
     ''' Only the combo's colour is read or set; the text box colour comes from the focus colours.
@@ -37,22 +37,22 @@ Public Class CComboBox
             Me.Height = ComboBox1.Height
         End Set
     End Property
-    Private M_gOTFOCUScOLOR As Color = Color.LightCyan
+    Private m_GotFocusColor As Color = Color.LightCyan
     Public Property Gotfocuscolor() As Color
         Get
-            Return M_gOTFOCUScOLOR
+            Return m_GotFocusColor
         End Get
         Set(ByVal Value As Color)
-            M_gOTFOCUScOLOR = Value
+            m_GotFocusColor = Value
         End Set
     End Property
-    Private M_LOSTFOCUScOLOR As Color = Color.White
+    Private m_LostFocusColor As Color = Color.White
     Public Property Lostfocuscolor() As Color
         Get
-            Return M_LOSTFOCUScOLOR
+            Return m_LostFocusColor
         End Get
         Set(ByVal Value As Color)
-            M_LOSTFOCUScOLOR = Value
+            m_LostFocusColor = Value
         End Set
     End Property
     Private Sub ComboBox1_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboBox1.GotFocus
@@ -83,7 +83,7 @@ Public Class CComboBox
             .Visible = True
         End With
         ComboBox1.Visible = False
-        ComboBox1.BackColor = M_LOSTFOCUScOLOR
+        ComboBox1.BackColor = m_LostFocusColor
         RaiseEvent LostFocus(sender, e)
     End Sub
     Private Sub combobox1_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboBox1.TextChanged
@@ -113,7 +113,7 @@ Public Class CComboBox
         ComboBox1.Width = Me.Width
     End Sub
     Private Sub TextBox1_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox1.GotFocus
-        TextBox1.BackColor = M_gOTFOCUScOLOR
+        TextBox1.BackColor = m_GotFocusColor
         If ComboBox1.Items.Count < 1 Then
             TextBox1.Text = ""
         Else
@@ -174,7 +174,7 @@ Public Class CComboBox
             End If
         End If
         TextBox1.Text = ComboBox1.Text
-        TextBox1.BackColor = M_LOSTFOCUScOLOR
+        TextBox1.BackColor = m_LostFocusColor
     End Sub
     ''' <summary>
     ''' Handlers get the combo's CancelEventArgs as Object and must cast it to cancel; sender is the

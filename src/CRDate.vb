@@ -3,14 +3,14 @@
 ''' date keeps focus.
 ''' </summary>
 Public Class CRDate
-    Private M_gOTFOCUScOLOR As System.Drawing.Color = System.Drawing.Color.LightCyan
-    Private M_LOSTFOCUScOLOR As System.Drawing.Color = System.Drawing.Color.White
+    Private m_GotFocusColor As System.Drawing.Color = System.Drawing.Color.LightCyan
+    Private m_LostFocusColor As System.Drawing.Color = System.Drawing.Color.White
 
     Private Sub CRDate_Load(sender As Object, e As EventArgs) Handles Me.Load
         MyBase.Font = TextBox1.Font
         Me.Height = TextBox1.Height
         Me.Width = TextBox1.Width
-        TextBox1.BackColor = M_LOSTFOCUScOLOR
+        TextBox1.BackColor = m_LostFocusColor
         m_AllowBlank = AllowBlank
     End Sub
     Public Overrides Property BackColor() As System.Drawing.Color
@@ -72,22 +72,22 @@ Public Class CRDate
     End Property
     Public Property Gotfocuscolor() As System.Drawing.Color
         Get
-            Return M_gOTFOCUScOLOR
+            Return m_GotFocusColor
         End Get
         Set(ByVal Value As System.Drawing.Color)
-            M_gOTFOCUScOLOR = Value
+            m_GotFocusColor = Value
         End Set
     End Property
     Public Property Lostfocuscolor() As System.Drawing.Color
         Get
-            Return M_LOSTFOCUScOLOR
+            Return m_LostFocusColor
         End Get
         Set(ByVal Value As System.Drawing.Color)
-            M_LOSTFOCUScOLOR = Value
+            m_LostFocusColor = Value
         End Set
     End Property
     Private Sub TextBox1_GotFocus(sender As Object, e As EventArgs) Handles TextBox1.GotFocus
-        TextBox1.BackColor = M_gOTFOCUScOLOR
+        TextBox1.BackColor = m_GotFocusColor
         TextBox1.SelectAll()
         ' The current text supplies the day, month and year defaults, so a partial re-entry keeps
         ' the missing parts. Parts absent from the text keep values stored at an earlier focus; an
@@ -107,7 +107,7 @@ Public Class CRDate
         ' Applied again after raising the event, so colour or selection changes made by a handler
         ' are overridden.
         RaiseEvent GotFocus(sender, e)
-        TextBox1.BackColor = M_gOTFOCUScOLOR
+        TextBox1.BackColor = m_GotFocusColor
         TextBox1.SelectAll()
  
     End Sub
@@ -134,7 +134,7 @@ Public Class CRDate
     End Property
 
     Private Sub TextBox1_LostFocus(sender As Object, e As EventArgs) Handles TextBox1.LostFocus
-        TextBox1.BackColor = M_LOSTFOCUScOLOR
+        TextBox1.BackColor = m_LostFocusColor
         RaiseEvent LostFocus(sender, e)
     End Sub
 

@@ -1,8 +1,8 @@
 Public Class CTextbox
 
-    Private M_gOTFOCUScOLOR As System.Drawing.Color = System.Drawing.Color.LightCyan
+    Private m_GotFocusColor As System.Drawing.Color = System.Drawing.Color.LightCyan
 
-    Private M_LOSTFOCUScOLOR As System.Drawing.Color = System.Drawing.Color.White
+    Private m_LostFocusColor As System.Drawing.Color = System.Drawing.Color.White
 
     ''' <summary>
     ''' -1 means free text with apostrophes stripped. Any other value is the number of decimals and
@@ -31,19 +31,19 @@ Public Class CTextbox
         TextBox1.Width = Me.Width
         TextBox1.Height = Me.Height
 
-        M_gOTFOCUScOLOR = M_gOTFOCUScOLOR
-        M_LOSTFOCUScOLOR = M_LOSTFOCUScOLOR
-        TextBox1.BackColor = M_LOSTFOCUScOLOR
+        m_GotFocusColor = m_GotFocusColor
+        m_LostFocusColor = m_LostFocusColor
+        TextBox1.BackColor = m_LostFocusColor
 
     End Sub
 
 
     Public Property Gotfocuscolor() As Color
         Get
-            Return Me.M_gOTFOCUScOLOR
+            Return Me.m_GotFocusColor
         End Get
         Set(ByVal value As Color)
-            Me.M_gOTFOCUScOLOR = value
+            Me.m_GotFocusColor = value
         End Set
     End Property
     Private Sub TextBox1_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox1.Enter
@@ -54,7 +54,7 @@ Public Class CTextbox
     End Sub
 
     Private Sub TextBox1_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox1.GotFocus
-        TextBox1.BackColor = M_gOTFOCUScOLOR
+        TextBox1.BackColor = m_GotFocusColor
         ' Selecting everything lets typing replace the old value.
         TextBox1.SelectAll()
 
@@ -95,10 +95,10 @@ Public Class CTextbox
 
     Public Property Lostfocuscolor() As Color
         Get
-            Return Me.M_LOSTFOCUScOLOR
+            Return Me.m_LostFocusColor
         End Get
         Set(ByVal value As Color)
-            Me.M_LOSTFOCUScOLOR = value
+            Me.m_LostFocusColor = value
         End Set
     End Property
 
@@ -174,7 +174,7 @@ Public Class CTextbox
 
     Private Sub TextBox1_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox1.LostFocus
 
-        TextBox1.BackColor = M_LOSTFOCUScOLOR
+        TextBox1.BackColor = m_LostFocusColor
         RaiseEvent LostFocus(sender, e)
 
 

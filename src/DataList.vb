@@ -7,8 +7,8 @@ Public Class DataList
     Dim IsOk As Boolean
     Dim m_TotalRows As Single
 
-    Dim M_gOTFOCUScOLOR As Color = Color.LightCyan
-    Dim M_LOSTFOCUScOLOR As Color = System.Drawing.Color.White
+    Dim m_GotFocusColor As Color = Color.LightCyan
+    Dim m_LostFocusColor As Color = System.Drawing.Color.White
 
 
     Dim Mvaluemember As String
@@ -93,18 +93,18 @@ Public Class DataList
    
     Public Property Gotfocuscolor() As Color
         Get
-            Return M_gOTFOCUScOLOR
+            Return m_GotFocusColor
         End Get
         Set(ByVal value As Color)
-            M_gOTFOCUScOLOR = value
+            m_GotFocusColor = value
         End Set
     End Property
     Public Property Lostfocuscolor() As Color
         Get
-            Return M_LOSTFOCUScOLOR
+            Return m_LostFocusColor
         End Get
         Set(ByVal value As Color)
-            M_LOSTFOCUScOLOR = value
+            m_LostFocusColor = value
         End Set
     End Property
 
@@ -224,7 +224,7 @@ Public Class DataList
 
 
     Private Sub TextBox1_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox1.GotFocus
-        TextBox1.BackColor = M_gOTFOCUScOLOR
+        TextBox1.BackColor = m_GotFocusColor
         RaiseEvent GotFocus(Me, e)
     End Sub
 
@@ -459,7 +459,7 @@ Public Class DataList
         RaiseEvent Keypress(sender, e)
     End Sub
     Private Sub TextBox1_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox1.LostFocus
-        TextBox1.BackColor = M_LOSTFOCUScOLOR
+        TextBox1.BackColor = m_LostFocusColor
     End Sub
     ''' <summary>
     ''' Removes spaces and common punctuation so that they do not affect matching. For example,

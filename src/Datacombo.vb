@@ -4,8 +4,8 @@
 ''' </summary>
 Public Class Datacombo
     Private m_TotalRows As Single
-    Private M_gOTFOCUScOLOR As Color = Color.LightCyan
-    Private M_LOSTFOCUScOLOR As Color = Color.White
+    Private m_GotFocusColor As Color = Color.LightCyan
+    Private m_LostFocusColor As Color = Color.White
 
     Public Event TextChanged(ByVal sender As Object, ByVal e As Object)
     Public Event Keydown(ByVal sender As Object, ByVal e As Object)
@@ -22,7 +22,7 @@ Public Class Datacombo
         ComboBox1.Visible = False
         ' Nothing else here changes this value, so the list-opening branches stay active.
         m_TotalRows = 10
-        ComboBox1.BackColor = M_LOSTFOCUScOLOR
+        ComboBox1.BackColor = m_LostFocusColor
     End Sub
 
 
@@ -55,24 +55,24 @@ Public Class Datacombo
 
     Public Property Gotfocuscolor As Color
         Get
-            Return M_gOTFOCUScOLOR
+            Return m_GotFocusColor
         End Get
         Set(ByVal value As Color)
-            M_gOTFOCUScOLOR = value
+            m_GotFocusColor = value
         End Set
     End Property
 
     Public Property Lostfocuscolor As Color
         Get
-            Return M_LOSTFOCUScOLOR
+            Return m_LostFocusColor
         End Get
         Set(ByVal value As Color)
-            M_LOSTFOCUScOLOR = value
+            m_LostFocusColor = value
         End Set
     End Property
 
     Private Sub ComboBox1_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboBox1.GotFocus
-        ComboBox1.BackColor = M_gOTFOCUScOLOR
+        ComboBox1.BackColor = m_GotFocusColor
     End Sub
 
     Private Sub ComboBox1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles ComboBox1.KeyDown
@@ -109,7 +109,7 @@ Public Class Datacombo
             .Visible = True
         End With
         ComboBox1.Visible = False
-        ComboBox1.BackColor = M_LOSTFOCUScOLOR
+        ComboBox1.BackColor = m_LostFocusColor
     End Sub
 
     Private Sub combobox1_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboBox1.TextChanged
@@ -167,7 +167,7 @@ Public Class Datacombo
     End Sub
 
     Private Sub TextBox1_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox1.GotFocus
-        TextBox1.BackColor = M_gOTFOCUScOLOR
+        TextBox1.BackColor = m_GotFocusColor
         TextBox1.Text = ComboBox1.Text
         ' Queued keys run after this handler returns. Home then Shift+End selects all the text, so
         ' typing replaces it.
@@ -250,7 +250,7 @@ Public Class Datacombo
 
     Private Sub TextBox1_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox1.LostFocus
         TextBox1.Text = ComboBox1.Text
-        TextBox1.BackColor = M_LOSTFOCUScOLOR
+        TextBox1.BackColor = m_LostFocusColor
     End Sub
 
     Private Sub ComboBox1_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles ComboBox1.Validating
