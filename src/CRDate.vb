@@ -11,7 +11,6 @@ Public Class CRDate
         Me.Height = TextBox1.Height
         Me.Width = TextBox1.Width
         TextBox1.BackColor = m_LostFocusColor
-        m_AllowBlank = AllowBlank
     End Sub
     Public Overrides Property BackColor() As System.Drawing.Color
         Get

@@ -31,8 +31,6 @@ Public Class CTextbox
         TextBox1.Width = Me.Width
         TextBox1.Height = Me.Height
 
-        m_GotFocusColor = m_GotFocusColor
-        m_LostFocusColor = m_LostFocusColor
         TextBox1.BackColor = m_LostFocusColor
 
     End Sub

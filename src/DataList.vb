@@ -366,13 +366,11 @@ Public Class DataList
         FRM.Top = Me.Top + Me.Height + 70
         FRM.Left = Me.Left + 70
 
-        FRM.Text = FRM.Top & " l: " & FRM.Left
         FRM.Text = "Select"
 
         ' Blocks until an Enter handler sets the window's DialogResult.
         FRM.ShowDialog()
         TextBox1.Text = MreturnText
-        Mreturnvalue = Mreturnvalue
      
     End Sub
 
