@@ -61,7 +61,7 @@ Public Class CComboBox
     Private Sub ComboBox1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles ComboBox1.KeyDown
         ' Enter picks the first item when none is chosen, then tabs on; Keydown is still raised
         ' for every key.
-        If e.KeyCode = 13 Then
+        If e.KeyCode = Keys.Enter Then
             If ComboBox1.Items.Count > 0 Then
                 If ComboBox1.SelectedIndex < 0 Then
                     ComboBox1.SelectedIndex = 0
@@ -136,7 +136,7 @@ Public Class CComboBox
         ' With an empty list, Enter moves to the next field and every other key is swallowed, so
         ' nothing can be typed.
         If ComboBox1.Items.Count < 1 Then
-            If Asc(e.KeyChar) = 13 Then
+            If Asc(e.KeyChar) = Keys.Enter Then
                 System.Windows.Forms.SendKeys.Send("{TAB}")
             Else
                 e.KeyChar = ChrW(0)
@@ -145,7 +145,7 @@ Public Class CComboBox
         End If
         ' Enter with nothing selected opens the list instead of leaving, so a choice is made
         ' first.
-        If Asc(e.KeyChar) = 13 Then
+        If Asc(e.KeyChar) = Keys.Enter Then
             If ComboBox1.SelectedIndex < 0 Then
                 cmbFocus()
             Else

@@ -115,9 +115,9 @@ Public Class CTextbox
 
     Private Sub TextBox1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TextBox1.KeyDown
         If Not TextBox1.Multiline Then
-            ' Key code 13 is Enter. Only single-line boxes move focus this way, so multi-line text
-            ' keeps Enter and the arrows for editing.
-            If e.KeyCode = 13 Or e.KeyCode = Keys.Down Then
+            ' Only single-line boxes move focus this way, so multi-line text keeps Enter and the
+            ' arrows for editing.
+            If e.KeyCode = Keys.Enter Or e.KeyCode = Keys.Down Then
                 SendKeys.Send("{tab}")
             ElseIf e.KeyCode = Keys.Up Then
                 SendKeys.Send("+{tab}")

@@ -89,7 +89,7 @@ Public Class Datacombo
     End Sub
 
     Private Sub ComboBox1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles ComboBox1.KeyPress
-        If Asc(e.KeyChar) = 13 Then
+        If Asc(e.KeyChar) = Keys.Enter Then
             SendKeys.Send("{TAB}")
             ' Handled, or Mono's combo drops the chosen row (SelectedIndex -1) and keeps its text.
             e.Handled = True
@@ -215,7 +215,7 @@ Public Class Datacombo
     End Sub
     Private Sub TextBox1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox1.KeyPress
         If m_TotalRows > 0 Then
-            If Asc(e.KeyChar) = 13 Then  ' Enter pressed
+            If Asc(e.KeyChar) = Keys.Enter Then
                 ' A result of -1 means the text does not start any list item. Enter then opens the
                 ' list instead of moving to the next field.
                 If ComboBox1.FindString(ComboBox1.Text) = -1 Then
@@ -238,7 +238,7 @@ Public Class Datacombo
                 End If
             End If
         Else
-            If Asc(e.KeyChar) = 13 Then
+            If Asc(e.KeyChar) = Keys.Enter Then
                 SendKeys.Send("{TAB}")
             Else
                 ' With no rows, every non-Enter key is discarded, so the field cannot be edited.
