@@ -180,11 +180,8 @@ Public Class CTextbox
 
     Private Sub CTextBox_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
 
-        Dim lop As Point
-        lop.X = 0
-        lop.Y = 0
         ' The inner TextBox fills the control from its top-left corner.
-        TextBox1.Location = lop
+        TextBox1.Location = New Point(0, 0)
 
         TextBox1.Width = Me.Width
         TextBox1.Height = Me.Height

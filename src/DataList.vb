@@ -276,17 +276,14 @@ Public Class DataList
         Dim iCount As Integer
         Dim i As Integer
         Dim LI As Windows.Forms.ListViewItem
-        Dim tempMstring As String
         Dim MyDataSet As DataSet = ds.DataSource
-
-        tempMstring = Mstring
 
         iCount = 0
         LV1.Items.Clear()
 
 
         For i = 0 To MyDataSet.Tables(0).Rows.Count - 1
-            If InStr(ReplaceGS(LCase(MyDataSet.Tables(0).Rows(i)(Mdisplaymember).ToString())), ReplaceGS(LCase(tempMstring))) > 0 Or ReplaceGS(LCase(tempMstring)) = "" Then
+            If InStr(ReplaceGS(LCase(MyDataSet.Tables(0).Rows(i)(Mdisplaymember).ToString())), ReplaceGS(LCase(Mstring))) > 0 Or ReplaceGS(LCase(Mstring)) = "" Then
 
                 ListViewAddNewItem(LV1, iCount)
                 LI = LV1.Items(iCount)
@@ -464,23 +461,19 @@ Public Class DataList
     ''' "a.b-c (1)" becomes "abc1".
     ''' </summary>
     Private Function ReplaceGS(ByVal Mstring As String) As String
-        Dim tempstring As String
-        tempstring = Mstring
-
-
-        tempstring = Replace(tempstring, " ", "")
-        tempstring = Replace(tempstring, ".", "")
-        tempstring = Replace(tempstring, "/", "")
-        tempstring = Replace(tempstring, "\", "")
-        tempstring = Replace(tempstring, "(", "")
-        tempstring = Replace(tempstring, ")", "")
-        tempstring = Replace(tempstring, "*", "")
-        tempstring = Replace(tempstring, "#", "")
-        tempstring = Replace(tempstring, "@", "")
-        tempstring = Replace(tempstring, "'", "")
-        tempstring = Replace(tempstring, "-", "")
-        tempstring = Replace(tempstring, "=", "")
-        tempstring = Replace(tempstring, "&", "")
-        ReplaceGS = tempstring
+        Mstring = Replace(Mstring, " ", "")
+        Mstring = Replace(Mstring, ".", "")
+        Mstring = Replace(Mstring, "/", "")
+        Mstring = Replace(Mstring, "\", "")
+        Mstring = Replace(Mstring, "(", "")
+        Mstring = Replace(Mstring, ")", "")
+        Mstring = Replace(Mstring, "*", "")
+        Mstring = Replace(Mstring, "#", "")
+        Mstring = Replace(Mstring, "@", "")
+        Mstring = Replace(Mstring, "'", "")
+        Mstring = Replace(Mstring, "-", "")
+        Mstring = Replace(Mstring, "=", "")
+        Mstring = Replace(Mstring, "&", "")
+        ReplaceGS = Mstring
     End Function
 End Class
