@@ -153,8 +153,7 @@ Public Class CComboBox
             End If
         Else
             cmbFocus()
-            ' The list opens on the newly focused combo before the typed character is replayed
-            ' into it.
+            ' The list opens on the newly focused combo before the typed character picks its item.
             ComboBox1.DroppedDown = True
             ' Only printable characters from 33 to 126 are passed on, so space and control keys
             ' just open the list. The character picks the next item it starts, as typing it in the
