@@ -79,10 +79,11 @@ Public Class Datacombo
         ' KeyDown runs before KeyPress. Enter therefore first chooses the row that the text starts,
         ' or, unmatched, moves to a list item, and KeyPress then tabs out.
         If e.KeyCode = Keys.Enter Then
-            If ComboBox1.FindString(ComboBox1.Text) = -1 Then
+            Dim found As Integer = ComboBox1.FindString(ComboBox1.Text)
+            If found = -1 Then
                 SendKeys.SendWait("{down}")
             Else
-                ComboBox1.SelectedIndex = ComboBox1.FindString(ComboBox1.Text)
+                ComboBox1.SelectedIndex = found
             End If
         End If
         RaiseEvent Keydown(sender, e)
